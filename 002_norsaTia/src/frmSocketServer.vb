@@ -55,10 +55,13 @@ Public Class frmSocketServer
 
         eRetCode = pAppPrevInstance()
 
-        ' Close does not leave this handler; the lines below still run.
+        ' Another copy is running: this one closes and leaves the handler. The flag keeps Shown,
+        ' which Mono still raises, from pumping away the quit that Close posts.
         If (eRetCode = eRetCode.ok) Then
+            mbolShown = True
             Me.Close()
             Me.Dispose()
+            Exit Sub
         End If
         Me.Text = "PORT : " & mTCP_IP_PORT
         'フォーム起動時の設定値取得
