@@ -6,17 +6,19 @@ Public Class clsSocketMsg
     Public pIpAddress As String = ""         'IPアドレス
     Public pPort As Integer = 65528
     Public pbolMsgPut As Boolean = False
-    Public pIntTheradCount As Integer
+    ' Shared by every send, so the threads of one send, each with its own object, count together.
+    Public Shared pIntTheradCount As Integer
     Public pIntAllCount As Integer
     '----------------------------------------------------------------------------------------------------------------
     Public Sub pSendMessage()
         Dim strMsg As String = ""
+        Dim tc As TcpClient = Nothing
         Try
             ' Counted before connecting, so a send still waiting on the connection already counts
             ' as in progress.
-            pIntTheradCount = pIntTheradCount + 1
+            Interlocked.Increment(pIntTheradCount)
             'サーバーに接続する
-            Dim tc As New TcpClient(pIpAddress, pPort)
+            tc = New TcpClient(pIpAddress, pPort)
 
             'NetworkStreamを取得
             Dim ns As NetworkStream = tc.GetStream()
@@ -42,6 +44,7 @@ Public Class clsSocketMsg
             'Enterが押されるまで待機する
             Console.ReadLine()
         Catch ex As Exception
+            If tc IsNot Nothing Then tc.Close()
 
             ' When pbolMsgPut is False, a failure shows no dialog.
             If pbolMsgPut = True Then
@@ -55,6 +58,6 @@ Public Class clsSocketMsg
 
         ' This runs after Try/Catch, so the in-progress count falls whether the send succeeded or
         ' failed.
-        pIntTheradCount = pIntTheradCount - 1
+        Interlocked.Decrement(pIntTheradCount)
     End Sub
 End Class

@@ -456,6 +456,8 @@ LABEL_THREAD_CHECK:
 
         Dim intThreadNum As Integer = CInt(pIn2Number(txtThreadNum.Text))
 
+        '処理中は閉じない
+        mbolExecute = True
         Call pShowMessageLabel(Me, lblMessage, True,
                       "送信中です...(Thread)", 3)
         Call pEnabledCommandBoutton(Me, False, False, True)
@@ -481,7 +483,7 @@ LABEL_THREAD_CHECK:
                 ' and refreshes the label every 100 polls, about every 2 seconds.
                 Do While True
                     '同時実行件数を超える時は、少し待機する
-                    If objSocMsg.pIntTheradCount <= intThreadNum Then
+                    If clsSocketMsg.pIntTheradCount <= intThreadNum Then
                         Exit Do
                     End If
 
@@ -494,11 +496,11 @@ LABEL_THREAD_CHECK:
                 Loop
                 intW = 0
 
+                ' Each thread gets its own objSocMsg, so the next pass cannot change the address
+                ' of a thread that has not read it yet.
+                objSocMsg = New clsSocketMsg With {.pMsg = objSocMsg.pMsg}
                 objSocMsg.pPort = mTCP_IP_PORT
                 objSocMsg.pIpAddress = lstTarget.Items.Item(intI)
-                ' Every thread runs pSendMessage on the one shared objSocMsg, and the next pass
-                ' overwrites pIpAddress, so the 20 ms pause sits between starting a thread and
-                ' that overwrite.
                 Dim objTask As New System.Threading.Thread(AddressOf objSocMsg.pSendMessage)
                 ' Foreground threads keep the process alive until their sends end, even after the
                 ' form closes.
@@ -515,6 +517,7 @@ LABEL_THREAD_CHECK:
         Call pShowMessageLabel(Me, lblMessage, False,
                                    "送信中です...", 3)
         Call pEnabledCommandBoutton(Me, True, False, True)
+        mbolExecute = False
 
         txtIpAddressText.Focus()
         Exit Sub

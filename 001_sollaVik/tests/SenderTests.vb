@@ -167,11 +167,14 @@ Public Class SenderTests
         Assert.Equal("メッセージが未設定です.", Answer(AddressOf f.cmdSendMessage.PerformClick, DialogResult.OK))
 
         f.txtMessage.Text = "お知らせ"
+        ' The user closes the window while the send runs: it stays open.
+        f.BeginInvoke(New MethodInvoker(AddressOf f.Close))
         Dim lstMsg As List(Of String) = Receive(2, AddressOf f.cmdSendMessage.PerformClick)
 
         Assert.Equal(2, lstMsg.Count)
         Assert.All(lstMsg, Sub(strMsg) Assert.Matches("^MSG@\d\d:\d\d\r\nお知らせ\n\z", strMsg))
         Assert.True(f.cmdSendMessage.Enabled)
+        Assert.False(f.IsDisposed)
     End Sub
 
     <Fact>

@@ -30,6 +30,7 @@ Public Class clsSocketServer
 
     Public Sub pSoketStart()
         Do
+            Dim client As System.Net.Sockets.TcpClient = Nothing
             Try
                 '1.listenするIPアドレスとポート番号を指定する
                 Dim ipString As String = "127.0.0.1"
@@ -43,7 +44,7 @@ Public Class clsSocketServer
                 mlistener.Start()
 
                 '2.クライアントからの接続要求を受け入れるTcpClientを返す
-                Dim client As System.Net.Sockets.TcpClient = mlistener.AcceptTcpClient()
+                client = mlistener.AcceptTcpClient()
                 '3.NetworkStreamを取得する
                 Dim ns As System.Net.Sockets.NetworkStream = client.GetStream()
 
@@ -72,6 +73,7 @@ Public Class clsSocketServer
                 '受信したデータを文字列に変換
                 Dim resMsg As String = enc.GetString(ms.GetBuffer(), 0, CInt(ms.Length))
                 ms.Close()
+                client.Close()
 
                 '末尾の\nを削除
                 resMsg = resMsg.TrimEnd(vbLf)
@@ -79,7 +81,8 @@ Public Class clsSocketServer
                 mlistener.Stop()
 
                 If resMsg.ToUpper.IndexOf("MSG@") > -1 Then
-                    resMsg = resMsg.Replace("MSG@", "")
+                    resMsg = System.Text.RegularExpressions.Regex.Replace(resMsg, "MSG@", "", _
+                        System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                     If resMsg.Length = 0 Then Continue Do
                     Dim objFrmMsg As New frmMSG()
                     objFrmMsg.txtMsg.Text = resMsg
@@ -92,7 +95,12 @@ Public Class clsSocketServer
                     pSetWindowPos2TopMost(objFrmMsg.Handle)
                     'FORM表示
                     objFrmMsg.ShowDialog()
+                    objFrmMsg.Dispose()
                 End If
+            Catch ex As System.IO.IOException
+                '読み取りの失敗・タイムアウトは、その接続を切り、待ち受けを続ける
+                client.Close()
+                mlistener.Stop()
             Catch ex As Exception
                 System.Console.WriteLine("エラーがありました.")
                 System.Console.WriteLine(" " & ex.Message)

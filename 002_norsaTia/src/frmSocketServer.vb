@@ -431,6 +431,8 @@ Public Class frmSocketServer
 
     Private Sub SocketServer()
         Do While 1 = 1
+            Dim listener As TcpListener = Nothing
+            Dim objClient As TcpClient = Nothing
             Try
 
                 '通信をする
@@ -447,14 +449,14 @@ Public Class frmSocketServer
                 Dim myPort As Integer = mTCP_IP_PORT
 
                 'TcpListenerオブジェクトを作成する
-                Dim listener As New TcpListener(IPAddress.IPv6Any, myPort)
+                listener = New TcpListener(IPAddress.IPv6Any, myPort)
                 listener.Server.SetSocketOption(SocketOptionLevel.IPv6, SocketOptionName.IPv6Only, 0)
 
                 'TcpListenerオブジェクトの使用開始
                 listener.Start()
 
 
-                Dim objClient As TcpClient = listener.AcceptTcpClient()
+                objClient = listener.AcceptTcpClient()
 
                 'NetworkStreamの取得
                 Dim objNetwork As NetworkStream = objClient.GetStream()
@@ -489,17 +491,18 @@ Public Class frmSocketServer
                 '受信したデータを文字列に変換する
                 Dim strMsg As String = enc.GetString(ms.GetBuffer(), 0, CInt(ms.Length))
                 ms.Close()
+                objClient.Close()
                 ' Only trailing line feeds go; a CR before them stays in the text.
                 strMsg = strMsg.TrimEnd(vbLf)
 
                 'TcpListenerオブジェクトの使用終了
                 listener.Stop()
-                ' The marker test ignores case and position, while the Replace below removes only
-                ' upper-case "MSG@", every occurrence of it.
+                ' The marker test and the Replace below both ignore case; the Replace removes every
+                ' occurrence of "MSG@".
                 If strMsg.ToUpper().IndexOf("MSG@") > -1 Then
 
                     '"MSG@"で始まるメッセージの時
-                    strMsg = strMsg.Replace("MSG@", "")
+                    strMsg = RegularExpressions.Regex.Replace(strMsg, "MSG@", "", RegularExpressions.RegexOptions.IgnoreCase)
 
                     ' A message that is only the marker shows nothing.
                     If strMsg.Length = 0 Then
@@ -524,13 +527,17 @@ Public Class frmSocketServer
                         ' The listener was stopped above, so the port takes no connections until
                         ' this dialog closes and the loop starts a new listener.
                         fMSG.ShowDialog()
+                        fMSG.Dispose()
                     End If
 
                 End If
 
+            Catch ex As IOException
+                ' A read that fails or times out (10 seconds) drops that client and listens again.
+                objClient.Close()
+                listener.Stop()
             Catch ex As Exception
-                ' Any exception, a 10-second read timeout included, ends the loop and the server
-                ' does not start again.
+                ' Any other exception ends the loop and the server does not start again.
                 Exit Do
             End Try
         Loop

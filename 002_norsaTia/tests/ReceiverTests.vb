@@ -172,6 +172,13 @@ Public Class ReceiverTests
     <Fact>
     Public Sub Receive_ShowsMarkedMessagesAndListensAgain()
         Start(True, True)
+        ' A client that sends no line end and stays connected is dropped when its read times out.
+        Assert.True(PumpUntil(AddressOf Listening))
+        Pump(500)
+        Using objClient As New TcpClient("127.0.0.1", 65528)
+            objClient.GetStream().WriteByte(65)
+            Pump(11000)
+        End Using
 
         Send("127.0.0.1", "MSG@こんにちは" & vbLf)
         Dim objMsg As frmMSG = WaitMessage()
