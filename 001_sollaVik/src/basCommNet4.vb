@@ -111,7 +111,7 @@ Module basCommNet4
         Next intI
     End Sub
 
-    Public Sub pEnabledCommandBoutton(ByVal objForm As System.Windows.Forms.Form, ByVal bolEnabled As Boolean,
+    Public Sub pEnabledCommandButton(ByVal objForm As System.Windows.Forms.Form, ByVal bolEnabled As Boolean,
                                       ByVal bolTextBox As Boolean, ByVal bolButton As Boolean)
         Dim objCtrl As System.Windows.Forms.Control
 

@@ -7,7 +7,7 @@ Public Class clsSocketMsg
     Public pPort As Integer = 65528
     Public pbolMsgPut As Boolean = False
     ' Shared by every send, so the threads of one send, each with its own object, count together.
-    Public Shared pIntTheradCount As Integer
+    Public Shared pIntThreadCount As Integer
     Public pIntAllCount As Integer
     '----------------------------------------------------------------------------------------------------------------
     Public Sub pSendMessage()
@@ -16,7 +16,7 @@ Public Class clsSocketMsg
         Try
             ' Counted before connecting, so a send still waiting on the connection already counts
             ' as in progress.
-            Interlocked.Increment(pIntTheradCount)
+            Interlocked.Increment(pIntThreadCount)
             'サーバーに接続する
             tc = New TcpClient(pIpAddress, pPort)
 
@@ -58,6 +58,6 @@ Public Class clsSocketMsg
 
         ' This runs after Try/Catch, so the in-progress count falls whether the send succeeded or
         ' failed.
-        Interlocked.Decrement(pIntTheradCount)
+        Interlocked.Decrement(pIntThreadCount)
     End Sub
 End Class

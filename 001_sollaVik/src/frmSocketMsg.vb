@@ -167,7 +167,7 @@ LABEL_LENGTH_ZERO:
         Else
             Call pShowMessageLabel(Me, lblMessage, True,
                                    "テスト送信中です...", 3)
-            Call pEnabledCommandBoutton(Me, False, False, True)
+            Call pEnabledCommandButton(Me, False, False, True)
 
 
             objSocMsg.pPort = mTCP_IP_PORT
@@ -182,7 +182,7 @@ LABEL_LENGTH_ZERO:
             objSocMsg.pSendMessage()
             Call pShowMessageLabel(Me, lblMessage, False,
                                    "テスト送信中です...", 3)
-            Call pEnabledCommandBoutton(Me, True, False, True)
+            Call pEnabledCommandButton(Me, True, False, True)
         End If
 
         txtIpAddressText.Focus()
@@ -427,7 +427,7 @@ LABEL_THREAD_CHECK:
 
         Call pShowMessageLabel(Me, lblMessage, True,
                        "送信中です...", 3)
-        Call pEnabledCommandBoutton(Me, False, False, True)
+        Call pEnabledCommandButton(Me, False, False, True)
 
 
         objSocMsg.pMsg = "MSG@" & Now.ToString("HH:mm") & vbCrLf & txtMessage.Text
@@ -440,7 +440,7 @@ LABEL_THREAD_CHECK:
 
         Call pShowMessageLabel(Me, lblMessage, False,
                                    "送信中です...", 3)
-        Call pEnabledCommandBoutton(Me, True, False, True)
+        Call pEnabledCommandButton(Me, True, False, True)
 
         txtIpAddressText.Focus()
         Exit Sub
@@ -460,10 +460,10 @@ LABEL_THREAD_CHECK:
         mbolExecute = True
         Call pShowMessageLabel(Me, lblMessage, True,
                       "送信中です...(Thread)", 3)
-        Call pEnabledCommandBoutton(Me, False, False, True)
+        Call pEnabledCommandButton(Me, False, False, True)
 
 
-        'Thraed起動
+        'Thread起動
         objSocMsg.pMsg = "MSG@" & Now.ToString("HH:mm") & vbCrLf & txtMessage.Text
 
         ' The designer sets MaxLength 2, so a typed count stays below 100. Anything under 10 is
@@ -479,11 +479,11 @@ LABEL_THREAD_CHECK:
                 lstTarget.SelectedIndex = intI
                 Application.DoEvents()
 
-                ' The wait ends once pIntTheradCount is at most intThreadNum. It polls every 20 ms
+                ' The wait ends once pIntThreadCount is at most intThreadNum. It polls every 20 ms
                 ' and refreshes the label every 100 polls, about every 2 seconds.
                 Do While True
                     '同時実行件数を超える時は、少し待機する
-                    If clsSocketMsg.pIntTheradCount <= intThreadNum Then
+                    If clsSocketMsg.pIntThreadCount <= intThreadNum Then
                         Exit Do
                     End If
 
@@ -516,7 +516,7 @@ LABEL_THREAD_CHECK:
 
         Call pShowMessageLabel(Me, lblMessage, False,
                                    "送信中です...", 3)
-        Call pEnabledCommandBoutton(Me, True, False, True)
+        Call pEnabledCommandButton(Me, True, False, True)
         mbolExecute = False
 
         txtIpAddressText.Focus()

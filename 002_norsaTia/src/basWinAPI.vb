@@ -113,7 +113,7 @@ Module basWinAPI
     Private mSC_CLOSE As IntPtr = &HF060
     Private mMF_BYCOMMAND As IntPtr = 0
 
-    Public Sub pRemoveTitleBarCloseButtom(ByRef objF As Form)
+    Public Sub pRemoveTitleBarCloseButton(ByRef objF As Form)
         Try
             Dim hMenuh As IntPtr = _
                 basWinAPI.GetSystemMenu(objF.Handle, False)
@@ -195,9 +195,9 @@ Module basWinAPI
     '*****************************************************************
     Public Function pDelDustBox(ByVal Handle As IntPtr) As eRetCode
         Dim rRtn As eRetCode
-        Dim srtPath As String = ""
+        Dim strPath As String = ""
         Try
-            rRtn = SHEmptyRecycleBin(Handle, srtPath, 1)
+            rRtn = SHEmptyRecycleBin(Handle, strPath, 1)
         Catch Ex As Exception
             rRtn = eRetCode.failed
         End Try

@@ -28,7 +28,7 @@ Public Class clsSocketServer
         End Try
     End Sub
 
-    Public Sub pSoketStart()
+    Public Sub pSocketStart()
         Do
             Dim client As System.Net.Sockets.TcpClient = Nothing
             Try
@@ -54,7 +54,7 @@ Public Class clsSocketServer
                 ns.WriteTimeout = 10000
 
                 Dim enc As System.Text.Encoding = System.Text.Encoding.UTF8
-                Dim receivedCount As Boolean = False
+                Dim bolDisconnected As Boolean = False
                 Dim ms As New System.IO.MemoryStream()
                 Dim resByteArray(255) As Byte
                 Dim resSize As Integer = 0
@@ -63,7 +63,7 @@ Public Class clsSocketServer
                     resSize = ns.Read(resByteArray, 0, resByteArray.Length)
                     '受信したデータを蓄積する
                     If resSize = 0 Then
-                        receivedCount = True
+                        bolDisconnected = True
                         Exit Do
                     End If
                     ms.Write(resByteArray, 0, resSize)

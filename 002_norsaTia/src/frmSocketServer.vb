@@ -11,7 +11,7 @@ Public Class frmSocketServer
     '　クラスのライブラリを取り込む
     Private mSock As New clsSocketServer()
     'スレッドでSocketServerを起動するフラグ
-    Private mTheradStartSocketServer As Boolean = False
+    Private mThreadStartSocketServer As Boolean = False
     ''' <summary>
     ''' Shown in the title; SocketServer listens on this port.
     ''' </summary>
@@ -68,7 +68,7 @@ Public Class frmSocketServer
         GetSaveFormSetting(eGetSave.eGet)
 
         objForm = Me
-        Call pRemoveTitleBarCloseButtom(objForm)
+        Call pRemoveTitleBarCloseButton(objForm)
 
         '自動起動チェック
         pRetVal = pChkRegKey2AutoStart()
@@ -104,7 +104,7 @@ Public Class frmSocketServer
                     Call GetSaveFormSetting(eGetSave.eSave)
 
                     'Socketサーバー起動
-                    TheradStartSocketServer()
+                    ThreadStartSocketServer()
 
                     MessageBox.Show(Me, strMsg, "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Me.Visible = False
@@ -121,7 +121,7 @@ Public Class frmSocketServer
                     Me.Visible = False
 
                     'Socketサーバー起動
-                    TheradStartSocketServer()
+                    ThreadStartSocketServer()
 
                 End If
             End If
@@ -159,7 +159,7 @@ Public Class frmSocketServer
                 strMsg = "自動実行に登録し" & vbCrLf & "でんごん君を起動しました."
                 MessageBox.Show(Me, strMsg, "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation) '終了メッセージ　変更可能
                 'Socketサーバー起動
-                TheradStartSocketServer()
+                ThreadStartSocketServer()
                 Me.Visible = False
             Else
                 strMsg = "レジストリ登録に失敗しました."
@@ -399,11 +399,11 @@ Public Class frmSocketServer
     '********************************************************************************
     'Summary  : ｺｰﾄﾞ実装
     '********************************************************************************
-    Private Sub TheradStartSocketServer()
+    Private Sub ThreadStartSocketServer()
 
         ' The flag is set only after Start succeeds, so a failed start can be retried and later
         ' calls never start a second thread.
-        If mTheradStartSocketServer = True Then Exit Sub
+        If mThreadStartSocketServer = True Then Exit Sub
 
         ' The thread is a foreground thread and would keep the process alive; the Closed handler
         ' aborts it.
@@ -413,14 +413,14 @@ Public Class frmSocketServer
             '実行するメソッドの名前を指定する
             mThread = New System.Threading.Thread( _
                 New System.Threading.ThreadStart( _
-                AddressOf mSock.pSoketStart))
+                AddressOf mSock.pSocketStart))
             'バックグラウンド実行を指定する
             mThread.IsBackground = False
             'スレッド実行開始(プライオリティ Normal)
             mThread.Start()
 
             'スレッド開始フラグオン
-            mTheradStartSocketServer = True
+            mThreadStartSocketServer = True
 
         Catch ex As Exception
 
@@ -465,7 +465,7 @@ Public Class frmSocketServer
                 objNetwork.WriteTimeout = 10000
 
                 Dim enc As Encoding = System.Text.Encoding.UTF8
-                Dim intDisconnected As Boolean = False
+                Dim bolDisconnected As Boolean = False
                 'データを受信する(クライアントから送られたデータを受信する)
                 Dim ms As System.IO.MemoryStream = New System.IO.MemoryStream()
                 Dim readBuffer As Byte() = New Byte(255) {}
@@ -478,7 +478,7 @@ Public Class frmSocketServer
                     intSize = objNetwork.Read(readBuffer, 0, readBuffer.Length)
                     '相手が切断された場合は０
                     If intSize = 0 Then
-                        intDisconnected = True
+                        bolDisconnected = True
                         ' Leaving here skips the line-feed test below, which with intSize 0 would
                         ' index readBuffer(-1).
                         Exit Do
