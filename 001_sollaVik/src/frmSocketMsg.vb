@@ -116,7 +116,6 @@ Public Class frmSocketMsg
         Dim eAns As MsgBoxResult = MsgBoxResult.No
 
         Dim strSelect As String = ""
-        Dim i As Integer = 0
 
         If lstTarget.Items.Count = 0 Then GoTo LABEL_LENGTH_ZERO
         If lstTarget.SelectedIndex = -1 Then GoTo LABEL_LENGTH_ZERO
@@ -205,24 +204,18 @@ LABEL_LENGTH_ZERO:
         Dim strWorkPath As String = ""
 
         Dim strFileName As String = ""
-        Dim intFileNum As Integer = 0
         Dim strFilePath As String = ""
 
         Dim intI As Integer = 0
-        Dim dblI As Double = 0.0
 
         Dim strLineData As String = ""
 
         Dim strKeyWord As String = ""
         Dim strValue As String = ""
 
-        Dim dblValue As Double = 0.0
-        Dim bolValue As Boolean = False
-
         'アプリケーションのフォルダーパス名を取得する
         strWorkPath = pGetAppPath()
 
-        intFileNum = FreeFile()
         ' The settings file is named after the executable and the form, so each form keeps its own
         ' file.
         strFileName = pGetApp2RouteExecuteName() & "_" & Me.Name & ".ini"
@@ -254,14 +247,6 @@ LABEL_LENGTH_ZERO:
                             ' first colon. For example, "MESSAGE:a:b" gives "MESSAGE:" and "a:b".
                             strKeyWord = Mid(strLineData, 1, intI)
                             strValue = Mid(strLineData, intI + 1)
-
-                            If UCase(strValue) = "TRUE" Then
-                                bolValue = True
-                            Else
-                                bolValue = False
-                            End If
-
-                            dblValue = pIn2Number(strValue)
 
                             ' Header lines such as "# File Make Date:..." fall to Case Else, and
                             ' separator lines without a colon never get here.
@@ -421,8 +406,6 @@ LABEL_THREAD_CHECK:
     Private Sub SendMessage()
         Dim objSocMsg As New clsSocketMsg
 
-        Dim strMsg As String = ""
-
         Dim intI As Integer = 0
 
         Call pShowMessageLabel(Me, lblMessage, True,
@@ -448,8 +431,6 @@ LABEL_THREAD_CHECK:
 
     Private Sub SendMessageThread()
         Dim objSocMsg As New clsSocketMsg
-
-        Dim strMsg As String = ""
 
         Dim intI As Integer = 0
         Dim intW As Integer = 0

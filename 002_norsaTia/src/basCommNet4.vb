@@ -12,11 +12,6 @@ Module basCommNet4
         eSave
     End Enum
 
-    Public Structure pinfWH
-        Dim Width As Integer
-        Dim Height As Integer
-    End Structure
-
     ' The result of the last call that the callers keep.
     Public pRetVal As eRetCode
 
@@ -107,13 +102,6 @@ Module basCommNet4
         Catch ex As Exception
         End Try
         pREGDel2AutoRun = eRet
-    End Function
-
-    Public Function pGetPrimaryScreenWH() As pinfWH
-        Dim objRet As pinfWH
-        objRet.Width = Screen.PrimaryScreen.Bounds.Width
-        objRet.Height = Screen.PrimaryScreen.Bounds.Height
-        pGetPrimaryScreenWH = objRet
     End Function
 
     Public Sub pGetScreenAreaXy(ByRef lngLeft As Long, ByRef lngTop As Long, ByRef lngRight As Long, ByRef lngBottom As Long)

@@ -211,7 +211,6 @@ Module basWinAPI
         Dim lngNextProcess As Integer
         Dim Pe As PROCESSENTRY32
         Dim strPEstring As String
-        Dim intProPID As Integer
         Dim rRtn As eRetCode = eRetCode.failed
         Dim i As Integer = -1
         Dim intLoopCnt As Integer = 0
@@ -231,7 +230,6 @@ Module basWinAPI
             Else
                 strPEstring = pIn2String(Pe.FileName, False, "")
             End If
-            intProPID = Pe.ProcessID
 
             i += 1
             ReDim Preserve rName(i)

@@ -33,9 +33,6 @@ Public Class clsSocketServer
             Dim client As System.Net.Sockets.TcpClient = Nothing
             Try
                 '1.listenするIPアドレスとポート番号を指定する
-                Dim ipString As String = "127.0.0.1"
-                Dim ipAdd As System.Net.IPAddress = System.Net.IPAddress.Parse(ipString)
-                Dim port As Integer = mTCP_IP_PORT
                 pStartlistener()
                 'すべてのインタフェースで待ち受ける
                 mlistener.Server.SetSocketOption(System.Net.Sockets.SocketOptionLevel.IPv6, _

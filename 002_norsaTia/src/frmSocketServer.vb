@@ -50,14 +50,9 @@ Public Class frmSocketServer
     Private Sub frmSocketServer_Load(ByVal sender As System.Object, _
                          ByVal e As System.EventArgs) _
                      Handles MyBase.Load
-        Dim objForm As System.Windows.Forms.Form
-        Dim eRetCode As eRetCode
-
-        eRetCode = pAppPrevInstance()
-
         ' Another copy is running: this one closes and leaves the handler. The flag keeps Shown,
         ' which Mono still raises, from pumping away the quit that Close posts.
-        If (eRetCode = eRetCode.ok) Then
+        If (pAppPrevInstance() = eRetCode.ok) Then
             mbolShown = True
             Me.Close()
             Me.Dispose()
@@ -67,8 +62,7 @@ Public Class frmSocketServer
         'フォーム起動時の設定値取得
         GetSaveFormSetting(eGetSave.eGet)
 
-        objForm = Me
-        Call pRemoveTitleBarCloseButton(objForm)
+        Call pRemoveTitleBarCloseButton(Me)
 
         '自動起動チェック
         pRetVal = pChkRegKey2AutoStart()
@@ -222,19 +216,12 @@ Public Class frmSocketServer
 
         '終了確認メッセージ
         strMsg = "でんごん君を終了します."
-        strMsg = "でんごん君を終了します."
         strMsg = strMsg & vbCrLf & "よろしいですか?"
         ret = MessageBox.Show(Me, strMsg, "確認", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
         If (ret = MsgBoxResult.No) Then
             Exit Sub
         End If
 
-        Try
-
-
-        Catch ex As Exception
-
-        End Try
         ' Close raises Closed, which stops the server and saves the settings.
         Call Close()
     End Sub
@@ -369,13 +356,10 @@ Public Class frmSocketServer
 
         Dim lngMaxHeight As Integer = Screen.GetWorkingArea(Me).Height       '起動画面の高さを示す
         Dim lngMaxWidth As Integer = Screen.GetWorkingArea(Me).Width       '起動画面の幅を示す
-        Dim objSubScreen As pinfWH = pGetPrimaryScreenWH()
 
         '次の座標のスクリーンを取得する
         'Screen.FromPoint(Cursor.Position)を使うと次の座標のスクリーンとなる
         'primaryは常に左上（0,0）の座標にある
-        Dim lngX As Integer = Cursor.Position.X
-        Dim lngY As Integer = Cursor.Position.Y
         Call pGetScreenAreaXy(lngLeft, lngTop, lngRight, lngBottom)
 
         ' With a 1920x1040 working area and a 150x100 form, this branch puts it at Left 1770, Top
@@ -436,20 +420,9 @@ Public Class frmSocketServer
             Try
 
                 '通信をする
-                'IPAddress.Parseメソッドに文字列を渡しても、IPアドレス
-                '独自の形式のインスタンス（IPAddressオブジェクト）に変換できる
-                ' 接続する相手のIPアドレス(Auto Dns)はローカルホストとする
-
-                Dim anIp As String = "127.0.0.1"
-                Dim objAnIp As System.Net.IPAddress = System.Net.IPAddress.Parse(anIp)
-
-                ' 接続ポート(番号は適当)
-
-
-                Dim myPort As Integer = mTCP_IP_PORT
 
                 'TcpListenerオブジェクトを作成する
-                listener = New TcpListener(IPAddress.IPv6Any, myPort)
+                listener = New TcpListener(IPAddress.IPv6Any, mTCP_IP_PORT)
                 listener.Server.SetSocketOption(SocketOptionLevel.IPv6, SocketOptionName.IPv6Only, 0)
 
                 'TcpListenerオブジェクトの使用開始
