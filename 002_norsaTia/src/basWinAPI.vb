@@ -126,12 +126,12 @@ Module basWinAPI
 
     Public Sub pSetWindowPos2Low(hWnd As Long, Optional bolSetWinPosXY As Boolean = True)
         Dim wrc As IntPtr = 0
-        Dim hWndInsertAfter As IntPtr = 1
+        Dim hWndInsertAfter As IntPtr = mHWND_BOTTOM
         Dim x As IntPtr = 0
         Dim y As IntPtr = 0
         Dim cx As IntPtr = 0
         Dim cy As IntPtr = 0
-        Dim wFlags As IntPtr = 3
+        Dim wFlags As IntPtr = mSWP_NOSIZE Or mSWP_NOMOVE
         Try
             Dim lpClassName As String = Nothing
             Dim lpWindowName As String = "Program Manager"
@@ -169,7 +169,7 @@ Module basWinAPI
         Dim y As IntPtr = 0
         Dim cx As IntPtr = 0
         Dim cy As IntPtr = 0
-        Dim wFlags As IntPtr = 3
+        Dim wFlags As IntPtr = mSWP_NOSIZE Or mSWP_NOMOVE
         Try
             wrc = SetWindowPos(hWnd, hWndInsertAfter, x, y, cx, cy, wFlags)
 
@@ -178,12 +178,12 @@ Module basWinAPI
     End Sub
     Public Sub pSetWindowPos2TopFocus(hWnd As Long)
         Dim wrc As IntPtr = 0
-        Dim hWndInsertAfter As IntPtr = 0
+        Dim hWndInsertAfter As IntPtr = mHWND_TOP
         Dim x As IntPtr = 0
         Dim y As IntPtr = 0
         Dim cx As IntPtr = 0
         Dim cy As IntPtr = 0
-        Dim wFlags As IntPtr = 3
+        Dim wFlags As IntPtr = mSWP_NOSIZE Or mSWP_NOMOVE
         Try
             wrc = SetWindowPos(hWnd, hWndInsertAfter, x, y, cx, cy, wFlags)
 
